@@ -46,18 +46,18 @@ Public Class Form1
         Dim tempr As Single
         Dim tempg As Single
         Dim tempb As Single
-        Dim temp As Single
+        Dim darkness As Single
         For y As Integer = 0 To bufferh - 1 Step CInt(dotsize)
             For x As Integer = 0 To bufferw - 1 Step CInt(dotsize)
                 tempr = MainRBuffer(x, y)
                 tempg = MainGBuffer(x, y)
                 tempb = MainBBuffer(x, y)
 
-                temp = (tempr + tempg + tempb) / 3 / 255
-                temp = 1 - temp
+                darkness = (tempr + tempg + tempb) / 3 / 255
+                darkness = 1 - darkness
                 ' Dot diameter is darkness times dotsize; with dotsize 10, mid grey gives 5 and
                 ' white draws nothing.
-                drawcircle(x, y, temp * dotsize, 2, tempr, tempg, tempb, CInt(bufferw), CInt(bufferh))
+                drawcircle(x, y, darkness * dotsize, 2, tempr, tempg, tempb, CInt(bufferw), CInt(bufferh))
             Next
         Next
 
@@ -68,24 +68,24 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' The radius argument acts as a diameter: the solid disc reaches radius/2 from (cx, cy), and a
-    ''' feather-wide ring fades into the output buffers.
+    ''' The solid disc reaches diameter/2 from (cx, cy), and a feather-wide ring fades into the output
+    ''' buffers.
     ''' </summary>
-    Sub drawcircle(ByVal cx As Single, ByVal cy As Single, ByVal radius As Single, ByVal feather As Single, ByVal r As Single, ByVal g As Single, ByVal b As Single, ByVal bufferw As Integer, ByVal bufferh As Integer)
+    Sub drawcircle(ByVal cx As Single, ByVal cy As Single, ByVal diameter As Single, ByVal feather As Single, ByVal r As Single, ByVal g As Single, ByVal b As Single, ByVal bufferw As Integer, ByVal bufferh As Integer)
 
         Dim x1 As Single
         Dim y1 As Single
-        x1 = Int(cx - radius / 2 - feather)
-        y1 = Int(cy - radius / 2 - feather)
+        x1 = Int(cx - diameter / 2 - feather)
+        y1 = Int(cy - diameter / 2 - feather)
         Dim x2 As Single
         Dim y2 As Single
-        x2 = Int(cx + radius / 2 + feather) + 1.0F
-        y2 = Int(cy + radius / 2 + feather) + 1.0F
+        x2 = Int(cx + diameter / 2 + feather) + 1.0F
+        y2 = Int(cy + diameter / 2 + feather) + 1.0F
 
         Dim innerR As Single
         Dim innerG As Single
         Dim innerB As Single
-        Dim d2 As Single
+        Dim distance As Single
         Dim alpha As Single
         Dim dx As Single
         Dim dy As Single
@@ -95,8 +95,8 @@ Public Class Form1
                 If x >= 0 And x < bufferw And y >= 0 And y < bufferh Then
                     dx = x - cx
                     dy = y - cy
-                    d2 = Math.Sqrt(dx * dx + dy * dy)
-                    If d2 <= radius / 2 Then         'inside the circle
+                    distance = Math.Sqrt(dx * dx + dy * dy)
+                    If distance <= diameter / 2 Then 'inside the circle
                         innerR = r
                         innerG = g
                         innerB = b
@@ -107,10 +107,10 @@ Public Class Form1
                         innerG = maingbuffer2(x, y)
                         innerB = mainbbuffer2(x, y)
                     End If
-                    If d2 > radius / 2 And d2 < radius / 2 + feather Then
-                        ' Alpha falls from 1 at the disc edge to 0 at radius/2 + feather; for
+                    If distance > diameter / 2 And distance < diameter / 2 + feather Then
+                        ' Alpha falls from 1 at the disc edge to 0 at diameter/2 + feather; for
                         ' example, feather 2 at 1 pixel past the edge gives (2 - 1) / 2 = 0.5.
-                        alpha = (feather - (d2 - radius / 2)) / feather
+                        alpha = (feather - (distance - diameter / 2)) / feather
                         innerR = r * alpha + innerR * (1.0F - alpha)
                         innerG = g * alpha + innerG * (1.0F - alpha)
                         innerB = b * alpha + innerB * (1.0F - alpha)
